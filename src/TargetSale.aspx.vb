@@ -200,7 +200,7 @@ Public Class Preferences_TargetSale
 
             strHTML &= " <tr class="" smallText""  >"
             strHTML &= " <td style=""  text-align:center;"" >" & CStr(i + 1) & " .</td>"
-            strHTML &= " <td style=""  text-align:left;"" >" & objData(i).ProductLevelName & " </td>"
+            strHTML &= " <td style=""  text-align:left;"" >" & Server.HtmlEncode(objData(i).ProductLevelName) & " </td>"
 
             If objData(i).ProductLevelID = CDbl(Request.Params("shopID")) And Request.Params("Action") = "update" Then
 
