@@ -78,7 +78,7 @@ Public Class TargetSaleTests
     Sub ListShowsEveryBranchWithThisYearsTargets()
         Dim withTargets = AddBranch(ThisYear, 100, 200)
         Dim withNone = AddBranch(ThisYear)
-        Sql("UPDATE ProductLevel SET ProductLevelName = '<i>A & B</i>' WHERE ProductLevelID = @p0", withNone)
+        Sql("UPDATE ProductLevel SET ProductLevelName = @p1 WHERE ProductLevelID = @p0", withNone, "<i>A & B</i>")
         Dim html = GetPage()
         Assert.Equal("&lt;i&gt;A &amp; B&lt;/i&gt;", Cells(html, withNone)(0))
         Assert.Equal(CStr(ThisYear), SelectedYear(html))
