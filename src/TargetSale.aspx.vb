@@ -1,5 +1,4 @@
 Imports POSMySQL.POSControl
-Imports POSMySQL.Logs
 Imports POSReportClass
 Imports MySql.Data.MySqlClient
 Imports System.Web.UI.WebControls
