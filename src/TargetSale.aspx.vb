@@ -164,11 +164,7 @@ Public Class Preferences_TargetSale
 
 
         Dim strHTML As String = ""
-        Dim strHTMLHead As String = ""
-        Dim dtDataList As New DataTable
         Dim i As Integer
-        Dim stxtValidator As String = ""
-        Dim decTotal As Decimal = 0
 
 
         strHTML &= " <table cellspacing="" 0""  cellpadding="" 4""  border="" 1""  style="" border-color:#000666;border-width:1px;border-style:None;border-collapse:collapse;width:100%;"" >"
